@@ -21,13 +21,19 @@ Public Class Browser
                 Function(Attr) Attr.Groups(1).Value, Function(Attr) WebUtility.HtmlDecode(Attr.Groups(2).Value)))
     End Function
 
-    ''' <summary>The posted name of the control with this ID whose tabindex is given.</summary>
+    Private Shared Function PostedName(ByVal Tag As Dictionary(Of String, String)) As String
+        Return If(Tag.ContainsKey("name"), Tag("name"), Regex.Match(If(Tag.ContainsKey("href"), Tag("href"), ""), "__doPostBack\('([^']*)'").Groups(1).Value)
+    End Function
+
+    ''' <summary>The tag of the control with this ID whose tabindex is given.</summary>
+    Private Function Find(ByVal ControlID As String, ByVal TabIndex As Integer) As Dictionary(Of String, String)
+        Dim Found = Tags(Html).FirstOrDefault(Function(Tag) PostedName(Tag).EndsWith("$" & ControlID) AndAlso If(Tag.ContainsKey("tabindex"), Tag("tabindex"), "0") = TabIndex.ToString)
+        If Found Is Nothing Then Throw New Exception(ControlID & " with tabindex " & TabIndex & " is not on the page")
+        Return Found
+    End Function
+
     Public Function Name(ByVal ControlID As String, ByVal TabIndex As Integer) As String
-        For Each Tag In Tags(Html)
-            Dim PostedName As String = If(Tag.ContainsKey("name"), Tag("name"), Regex.Match(If(Tag.ContainsKey("href"), Tag("href"), ""), "__doPostBack\('([^']*)'").Groups(1).Value)
-            If PostedName.EndsWith("$" & ControlID) AndAlso If(Tag.ContainsKey("tabindex"), Tag("tabindex"), "0") = TabIndex.ToString Then Return PostedName
-        Next
-        Throw New Exception(ControlID & " with tabindex " & TabIndex & " is not on the page")
+        Return PostedName(Find(ControlID, TabIndex))
     End Function
 
     ''' <summary>The ReasonIDs listed, in their order on the page.</summary>
@@ -37,7 +43,7 @@ Public Class Browser
 
     ''' <summary>The up and down arrow images of a listed reason.</summary>
     Public Function Arrows(ByVal ReasonID As Integer) As String()
-        Return {"ImgUp", "ImgDown"}.Select(Function(ControlID) Tags(Html).First(Function(Tag) Tag.ContainsKey("name") AndAlso Tag("name") = Name(ControlID, ReasonID))("src")).ToArray
+        Return {"ImgUp", "ImgDown"}.Select(Function(ControlID) Find(ControlID, ReasonID)("src")).ToArray
     End Function
 
     ''' <summary>Posts the form with the given fields besides its hidden and text inputs.</summary>
