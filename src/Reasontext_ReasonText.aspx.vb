@@ -360,9 +360,9 @@ Partial Class Reasontext_ReasonText
             Dim BtnAddReason As Button = CType(GvReasonGroup.Rows(indexGroup).FindControl("BtnAddReason"), Button)
 
             LblReason.Text = "แก้ไขเหตุผล"
-            ' The reason being edited is held in the session until BtnEditReason_Click runs.
-            ' Choosing Edit again replaces it, even from another group.
-            Session("ReasonID") = Dt_Reason.Rows(0).Item("ReasonID")
+            ' The reason being edited is held in the session, under its group's row, until
+            ' BtnEditReason_Click of that row runs. Choosing Edit again in the same group replaces it.
+            Session("ReasonID" & indexGroup) = Dt_Reason.Rows(0).Item("ReasonID")
             TxtReason.Text = Dt_Reason.Rows(0).Item("ReasonText")
             BtnEditReason.Visible = True
             BtnCancel.Visible = True
@@ -383,8 +383,8 @@ Partial Class Reasontext_ReasonText
 
         Dim Err As String = ""
         ' Session values are Object, so this conversion fails if no Edit was chosen in this
-        ' session.
-        Dim ReasonID As Integer = Session("ReasonID")
+        ' group in this session.
+        Dim ReasonID As Integer = Session("ReasonID" & sender.tabindex)
 
         If TxtReason.Text = "" Then
             ScriptManager.RegisterStartupScript(Page, GetType(String), "Test", "<script>alert('กรุณากรอก ข้อความ');</script>", False)

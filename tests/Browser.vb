@@ -47,12 +47,11 @@ Public Class Browser
     End Function
 
     ''' <summary>Posts the form with the given fields besides its hidden and text inputs.</summary>
-    Public Sub Post(ByVal Text As String, ParamArray Fields() As String)
+    Public Sub Post(ParamArray Fields() As String)
         Dim Form As New Dictionary(Of String, String)
         For Each Tag In Tags(Html).Where(Function(T) T.ContainsKey("name") AndAlso (T("type") = "hidden" OrElse T("type") = "text"))
             Form(Tag("name")) = If(Tag.ContainsKey("value"), Tag("value"), "")
         Next
-        If Text IsNot Nothing Then Form(Form.Keys.Single(Function(Key) Key.EndsWith("$TxtReason"))) = Text
         For i As Integer = 0 To Fields.Length - 1 Step 2
             Form(Fields(i)) = Fields(i + 1)
         Next
@@ -61,15 +60,16 @@ Public Class Browser
 
     Public Sub ClickImage(ByVal ControlID As String, ByVal TabIndex As Integer)
         Dim PostedName As String = Name(ControlID, TabIndex)
-        Post(Nothing, PostedName & ".x", "5", PostedName & ".y", "5")
+        Post(PostedName & ".x", "5", PostedName & ".y", "5")
     End Sub
 
     Public Sub ClickLink(ByVal ControlID As String, ByVal ReasonID As Integer)
-        Post(Nothing, "__EVENTTARGET", Name(ControlID, ReasonID), "__EVENTARGUMENT", "")
+        Post("__EVENTTARGET", Name(ControlID, ReasonID), "__EVENTARGUMENT", "")
     End Sub
 
-    ''' <summary>Types the text into the open form's text box and clicks one of its buttons.</summary>
+    ''' <summary>Types the text into the group's text box and clicks one of its buttons.</summary>
     Public Sub ClickButton(ByVal ControlID As String, ByVal GroupID As Integer, ByVal Text As String)
-        Post(Text, Name(ControlID, GroupID - 1), "x")
+        Dim Button As String = Name(ControlID, GroupID - 1)
+        Post(Button.Replace("$" & ControlID, "$TxtReason"), Text, Button, "x")
     End Sub
 End Class

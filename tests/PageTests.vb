@@ -69,6 +69,8 @@ Public Class PageTests
         Page.ClickLink("LbntEdit", 401)
         Assert.Contains("$BtnCancel", Page.Html)
         Assert.DoesNotContain("$BtnAddReason", Page.Html)
+        Page.ClickImage("ImgSearch", 17 - 1)
+        Page.ClickLink("LbntEdit", 403)
         Page.ClickButton("BtnEditReason", 11, "Edit new")
         Assert.Contains(">เพิ่มเหตุผล<", Page.Html)
         Assert.Contains("$BtnAddReason", Page.Html)
@@ -77,6 +79,7 @@ Public Class PageTests
         Assert.Contains("Edit other", Stored)
         Assert.DoesNotContain("Edit old", Stored)
         Assert.DoesNotContain("Edit cancelled", Stored)
+        Assert.Contains("Edit second group", Opened(17).Html)
     End Sub
 
     <Fact>
