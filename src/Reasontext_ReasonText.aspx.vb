@@ -68,8 +68,8 @@ Partial Class Reasontext_ReasonText
     ''' Matching is exact and case-sensitive. Any other name clears strText, so the caller shows the
     ''' stored name.
     ''' </summary>
-    Sub SearchText(ByVal ReasoonGroupName As String)
-        Select Case ReasoonGroupName
+    Sub SearchText(ByVal ReasonGroupName As String)
+        Select Case ReasonGroupName
             Case "Void Transaction"
                 strText = "ยกเลิกใบเสร็จ"
             Case "Void/ Delete Order"
