@@ -513,13 +513,12 @@ Partial Class Reasontext_ReasonText
 
             Dim Dt_ReasonAfter As New DataTable
             Dt_ReasonAfter = getInfo.ReasontextByID(objCnn, AfterReasonID)
-            ' Despite its name, OrderingBefore holds the ordering of the row below.
-            Dim OrderingBefore As Integer = Dt_ReasonAfter.Rows(0).Item("Ordering")
+            Dim OrderingAfter As Integer = Dt_ReasonAfter.Rows(0).Item("Ordering")
 
             Dim Err As String = ""
             ' Same two-step swap as ImgUp_Click. If the second update fails, the first stays
             ' saved.
-            If getInfo.UpdateOrdering(objCnn, OrderingBefore, ReasonID, Err) = False Then
+            If getInfo.UpdateOrdering(objCnn, OrderingAfter, ReasonID, Err) = False Then
                 LblErr.Text = Err
             Else
                 If getInfo.UpdateOrdering(objCnn, OrderingOld, AfterReasonID, Err) = False Then
