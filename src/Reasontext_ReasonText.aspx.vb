@@ -162,13 +162,13 @@ Partial Class Reasontext_ReasonText
             Dim BtnEditGrid As Button = CType(e.Row.Cells(0).FindControl("BtnEditReason"), Button)
             Dim BtnCancelGrid As Button = CType(e.Row.Cells(0).FindControl("BtnCancel"), Button)
             ImageSearchGrid.CommandArgument = Index.ToString
-            ImageSearchGrid.TabIndex = Index.ToString
+            ImageSearchGrid.TabIndex = Index
             BtnAddGrid.CommandArgument = Index.ToString
-            BtnAddGrid.TabIndex = Index.ToString
+            BtnAddGrid.TabIndex = Index
             BtnEditGrid.CommandArgument = Index.ToString
-            BtnEditGrid.TabIndex = Index.ToString
+            BtnEditGrid.TabIndex = Index
             BtnCancelGrid.CommandArgument = Index.ToString
-            BtnCancelGrid.TabIndex = Index.ToString
+            BtnCancelGrid.TabIndex = Index
             Index += 1
         End If
     End Sub
@@ -196,7 +196,7 @@ Partial Class Reasontext_ReasonText
             ' query.
             If GvReason.Rows.Count = 0 Then
                 Dim Dt_GV As New DataTable
-                Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString)
+                Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value)
                 If Dt_GV.Rows.Count > 0 Then
                     ' Session("Dt_Reason") must hold the same rows, in the same order, before
                     ' DataBind. GvReason_RowDataBound reads each row's ReasonID from it by
@@ -242,10 +242,10 @@ Partial Class Reasontext_ReasonText
                 ' The ReasonID value is taken over the whole table, but the Ordering value only
                 ' within this group.
                 Dim MaxReasonID As Integer = getInfo.SearchMaxID(objCnn, "reasontext", "ReasonID", SelectMax.All, 0)
-                Dim MaxOrdering As Integer = getInfo.SearchMaxID(objCnn, "reasontext", "Ordering", SelectMax.ReasonGroupID, GvReasonGroup.DataKeys(sender.tabindex).Value.ToString)
-                If getInfo.ReasontextInsert(objCnn, MaxReasonID, GvReasonGroup.DataKeys(sender.tabindex).Value.ToString, TxtReason.Text, MaxOrdering, Err) = True Then
+                Dim MaxOrdering As Integer = getInfo.SearchMaxID(objCnn, "reasontext", "Ordering", SelectMax.ReasonGroupID, GvReasonGroup.DataKeys(sender.tabindex).Value)
+                If getInfo.ReasontextInsert(objCnn, MaxReasonID, GvReasonGroup.DataKeys(sender.tabindex).Value, TxtReason.Text, MaxOrdering, Err) = True Then
                     Dim Dt_GV As New DataTable
-                    Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString)
+                    Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value)
 
                     Session("Dt_Reason") = Dt_GV
 
@@ -391,9 +391,9 @@ Partial Class Reasontext_ReasonText
         Else
             ' The group ID sent with the update comes from the row of the clicked button, not from
             ' the reason that was read in LbntEdit_Click.
-            If getInfo.ReasontextUpdate(objCnn, ReasonID, GvReasonGroup.DataKeys(sender.tabindex).Value.ToString, TxtReason.Text, Err) = True Then
+            If getInfo.ReasontextUpdate(objCnn, ReasonID, GvReasonGroup.DataKeys(sender.tabindex).Value, TxtReason.Text, Err) = True Then
                 Dim Dt_GV As New DataTable
-                Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString)
+                Dt_GV = SearchReasonByGroupID(GvReasonGroup.DataKeys(sender.tabindex).Value)
                 Session("Dt_Reason") = Dt_GV
                 GvReason.DataSource = Dt_GV
                 AddHandler GvReason.RowDataBound, AddressOf GvReason_RowDataBound
@@ -453,7 +453,7 @@ Partial Class Reasontext_ReasonText
 
             ' On the first row, indexReason - 1 is -1. Reading DataKeys(-1) throws, and the Catch
             ' block shows the exception.
-            Dim BeforeReasonID As Integer = GvReason.DataKeys(indexReason - 1).Value.ToString
+            Dim BeforeReasonID As Integer = GvReason.DataKeys(indexReason - 1).Value
 
 
             Dim Dt_ReasonBefore As New DataTable
@@ -509,7 +509,7 @@ Partial Class Reasontext_ReasonText
 
             ' On the last row, indexReason + 1 is past the end. Reading it throws, and the Catch
             ' block shows the exception.
-            Dim AfterReasonID As Integer = GvReason.DataKeys(indexReason + 1).Value.ToString
+            Dim AfterReasonID As Integer = GvReason.DataKeys(indexReason + 1).Value
 
             Dim Dt_ReasonAfter As New DataTable
             Dt_ReasonAfter = getInfo.ReasontextByID(objCnn, AfterReasonID)
