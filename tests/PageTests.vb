@@ -17,7 +17,7 @@ Public Class PageTests
     End Function
 
     <Fact>
-    Public Sub Job1_OpenListsEveryGroupKnownNamesInThai()
+    Public Sub OpenListsEveryGroupKnownNamesInThai()
         Dim Html As String = New Browser().Html
         For Each Shown In {"ยกเลิกใบเสร็จ", "ยกเลิกรายการ", "พิมพ์ใบเสร็จซ้ำ", "พิมพ์รายการซ้ำ", "เปลี่ยนโต๊ะ", "รวมโต๊ะ", "ย้ายรายการ", "เปิดลิ้นชัก", "Expand Test", "Empty Text Test"}
             Assert.Contains(Shown, Html)
@@ -26,7 +26,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ExpandShowsReasonsInOrderWithArrowsCollapseHidesThem()
+    Public Sub ExpandShowsReasonsInOrderWithArrowsCollapseHidesThem()
         Dim Page As Browser = Opened(9)
         Assert.Equal({202, 201, 203}, Page.Listed)
         Assert.Equal({Spacer, Down}, Page.Arrows(202))
@@ -39,7 +39,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job2_OneReasonHasNoArrowsAnEmptyGroupOnlyTheForm()
+    Public Sub OneReasonHasNoArrowsAnEmptyGroupOnlyTheForm()
         Dim Page As Browser = Opened(14)
         Assert.Equal({Spacer, Spacer}, Page.Arrows(701))
         Page = Opened(15)
@@ -48,7 +48,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job3_AddedReasonComesLastWithTheNextFreeID()
+    Public Sub AddedReasonComesLastWithTheNextFreeID()
         Dim Page As Browser = Opened(10)
         Page.ClickButton("BtnAddReason", 10, "เพิ่มใหม่")
         Dim Added As Integer = Page.Listed.Last
@@ -58,7 +58,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job4_EditSavesAndCancelStoresNothing()
+    Public Sub EditSavesAndCancelStoresNothing()
         Dim Page As Browser = Opened(11)
         Page.ClickLink("LbntEdit", 402)
         Assert.Contains(">แก้ไขเหตุผล<", Page.Html)
@@ -83,7 +83,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job5_DeletedReasonIsGone()
+    Public Sub DeletedReasonIsGone()
         Dim Page As Browser = Opened(12)
         Page.ClickLink("LbntDeleted", 501)
         Assert.Equal({502}, Page.Listed)
@@ -91,7 +91,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Job6_MoveSwapsWithTheNeighbour()
+    Public Sub MoveSwapsWithTheNeighbour()
         Dim Page As Browser = Opened(13)
         Page.ClickImage("ImgDown", 601)
         Assert.Equal({602, 601, 603}, Page.Listed)
